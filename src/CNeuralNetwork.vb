@@ -136,12 +136,19 @@ Public Class CNeuralNetwork
     '***************************************************************************
     '** IMPLEMENTATION
     '***************************************************************************
+    ''' <summary>
+    ''' Sets nothing: the host sets Inputs and the rest, and a learning rate of 0 means 0.05 to
+    ''' frmNNRun.
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
     ' To be added for Serialization flags
     Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, _
                         ByVal oContext As System.Runtime.Serialization.StreamingContext)
         ' Keys and types must match GetObjectData. The learning rate, Path, hidden activations,
-        ' sample counts, Quit and Manual are not stored and start at their defaults. mafNet stays
-        ' Nothing until InitializeNetwork or LoadNetwork sizes it.
+        ' sample counts, Quit and Manual are not stored and start at their defaults. The hidden
+        ' activation arrays are sized at the end, so RunNetwork works with the stored weights.
         mafWih = CType(oData.GetValue("mafWih", GetType(Single(,))), Single(,))
         mafWhh = CType(oData.GetValue("mafWhh", GetType(Single(,))), Single(,))
         mafWho = CType(oData.GetValue("mafWho", GetType(Single())), Single())
@@ -174,6 +181,8 @@ Public Class CNeuralNetwork
         mnNumEpochs = CType(oData.GetValue("mnNumEpochs", GetType(Integer)), Integer)
         mnTransferFunction = CType(oData.GetValue("mnTransferFunction", GetType(Integer)), enuTransferFunction)
         mnSamplesOutOfRange = CType(oData.GetValue("mnSamplesOutOfRange", GetType(Integer)), Integer)
+        ReDim mafNet(mnNumHiddenNeurons - 1)
+        ReDim mafNet2(mnNumHiddenNeuronsTwo - 1)
     End Sub
 
     ' To be added for Serialization 
@@ -2735,7 +2744,7 @@ Public Class CNeuralNetwork
             For i = 0 To lEndRec
                 If anSignals(i) = CType(IIf(bLong, 1, 2), Short) Then
                     For k = 0 To Me.mnNumInputs - 1
-                        afInputs(k) = CType(IIf(bLong, afDataSetLong(j, k), afDataSetShort(j, k)), Single)
+                        afInputs(k) = If(bLong, afDataSetLong(j, k), afDataSetShort(j, k))
                     Next
                     If bLong Then
                         afOutputIndiLong(i) = Me.RunNetwork(afInputs)

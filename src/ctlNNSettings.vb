@@ -579,7 +579,9 @@ Public Class ctlNNSettings
 
     ''' <summary>
     ''' General fields are saved on every change once the whole panel validates. Per-side fields are
-    ''' only marked dirty here; they are saved when the side is switched or GetValues runs.
+    ''' only marked dirty here; they are saved when the side is switched or GetValues runs. In
+    ''' parameter mode nothing is saved here, because the restore handlers, which run after this
+    ''' one, read the stored values back into the controls.
     ''' </summary>
     Private Sub DirtyEvent(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNumIndividuals.TextChanged, txtLastDate.TextChanged, txtBarsPriorTo.TextChanged, txtSamplesOutOfRange.TextChanged, txtIterations.TextChanged, txtHiddenNeurons.TextChanged, txtMaxSamples.TextChanged, txtHiddenNeuronsEL.TextChanged, optCluster.CheckedChanged, optIndividual.CheckedChanged, optAllSymbols.CheckedChanged, optDynamic.CheckedChanged, lstTransferFunction.SelectedIndexChanged, optStatic.CheckedChanged, optHigh.CheckedChanged, optLow.CheckedChanged, optMedium.CheckedChanged, lstDynamicStep.SelectedIndexChanged, optOneSymbol.CheckedChanged
         Const sFuncName As String = "DirtyEvent"
@@ -587,7 +589,7 @@ Public Class ctlNNSettings
         Try
             ' In a single-line If the nested If only runs when mbInitialized is True, while the
             ' dirty flag below is always set.
-            If mbInitialized Then If ValidateInput(False) Then SaveGeneralSettings()
+            If mbInitialized And mdelAddParam Is Nothing Then If ValidateInput(False) Then SaveGeneralSettings()
             mbDirty = True
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)

@@ -17,6 +17,16 @@ Public Class frmNNRun
 
     Private mnNumShorts As Integer
 
+    ''' <summary>
+    ''' Creates the designer's controls and the two run-time controls that InitializeNSComponents
+    ''' puts in the places of their placeholder labels when the form loads.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        ctlFitnessCurve1 = New OTUtility2009.ctlCurvePlot
+        ctlNNSettings1 = New ctlNNSettings
+    End Sub
+
     Protected Overrides Sub InitializeNSComponents()
         ' The runtime controls take the size and position of the hidden designer placeholder
         ' labels.
