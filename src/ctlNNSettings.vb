@@ -587,8 +587,8 @@ Public Class ctlNNSettings
         Const sFuncName As String = "DirtyEvent"
         Dim sProcessName As String = String.Empty
         Try
-            ' In a single-line If the nested If only runs when mbInitialized is True, while the
-            ' dirty flag below is always set.
+            ' In a single-line If the nested If only runs when mbInitialized is True outside
+            ' parameter mode, while the dirty flag below is always set.
             If mbInitialized And mdelAddParam Is Nothing Then If ValidateInput(False) Then SaveGeneralSettings()
             mbDirty = True
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
