@@ -127,13 +127,13 @@ Module modExample
                 End Using
             Next
 
+            Dim sValues As String = "@Symbol, @Date, @TargetDate, @Target"
+            For j As Integer = 1 To nInputs
+                sValues = sValues & ", @Input" & j
+            Next
             Using oTrans As SqliteTransaction = oConn.BeginTransaction()
                 For Each oSample As CSample In aoSamples
                     Dim sSuffix As String = If(oSample.bLong, CNeuralNetwork.LONG_DATA_TABLE, CNeuralNetwork.SHORT_DATA_TABLE)
-                    Dim sValues As String = "@Symbol, @Date, @TargetDate, @Target"
-                    For j As Integer = 1 To nInputs
-                        sValues = sValues & ", @Input" & j
-                    Next
                     Using oCmd As New SqliteCommand("INSERT INTO [" & UNIQUE_ID & sSuffix & "] VALUES (" & sValues & ")", oConn, oTrans)
                         oCmd.Parameters.AddWithValue("@Symbol", oSample.sSymbol)
                         oCmd.Parameters.AddWithValue("@Date", oSample.dDate)
