@@ -340,7 +340,7 @@ Public Class CNeuralNetwork
                 bMatch = True
                 ' The same key fields that SaveNetwork writes decide which rows belong to this
                 ' network.
-                If Not mbGlobal Then bMatch = (sSymbol = SQLFixup(CStr(dtDataWih.Rows(N).Item("Symbol"))))
+                If Not mbGlobal Then bMatch = (sSymbol = CStr(dtDataWih.Rows(N).Item("Symbol")))
                 If mbDynamic Then bMatch = bMatch And (dDate = CDate(dtDataWih.Rows(N)("Date")))
                 If mbCluster Then bMatch = bMatch And (nIndividual = CInt(dtDataWih.Rows(N)("Individual")))
 
@@ -361,7 +361,7 @@ Public Class CNeuralNetwork
                 nHiddenHiddenCounter = 0
                 For N = 0 To dtDataWhh.Rows.Count - 1
                     bMatch = True
-                    If Not mbGlobal Then bMatch = (sSymbol = SQLFixup(CStr(dtDataWhh.Rows(N).Item("Symbol"))))
+                    If Not mbGlobal Then bMatch = (sSymbol = CStr(dtDataWhh.Rows(N).Item("Symbol")))
                     If mbDynamic Then bMatch = bMatch And (dDate = CDate(dtDataWhh.Rows(N)("Date")))
                     If mbCluster Then bMatch = bMatch And (nIndividual = CInt(dtDataWhh.Rows(N)("Individual")))
 
@@ -382,7 +382,7 @@ Public Class CNeuralNetwork
             nHiddenOutputCounter = 0
             For N = 0 To dtDataWho.Rows.Count - 1
                 bMatch = True
-                If Not mbGlobal Then bMatch = (sSymbol = SQLFixup(CStr(dtDataWho.Rows(N).Item("Symbol"))))
+                If Not mbGlobal Then bMatch = (sSymbol = CStr(dtDataWho.Rows(N).Item("Symbol")))
                 If mbDynamic Then bMatch = bMatch And (dDate = CDate(dtDataWho.Rows(N)("Date")))
                 If mbCluster Then bMatch = bMatch And (nIndividual = CInt(dtDataWho.Rows(N)("Individual")))
 
@@ -399,7 +399,7 @@ Public Class CNeuralNetwork
             nGridCounter = 0
             For N = 0 To dtDataGrid.Rows.Count - 1
                 bMatch = True
-                If Not mbGlobal Then bMatch = (sSymbol = SQLFixup(CStr(dtDataGrid.Rows(N).Item("Symbol"))))
+                If Not mbGlobal Then bMatch = (sSymbol = CStr(dtDataGrid.Rows(N).Item("Symbol")))
                 If mbDynamic Then bMatch = bMatch And (dDate = CDate(dtDataGrid.Rows(N)("Date")))
                 If mbCluster Then bMatch = bMatch And (nIndividual = CInt(dtDataGrid.Rows(N)("Individual")))
 
@@ -425,8 +425,9 @@ Public Class CNeuralNetwork
 
     ''' <summary>
     ''' Loads one side from the database at Path. Returns False and clears the weights, so
-    ''' RunNetwork returns 0, in three cases: that side has no certainty table, the symbol (unless
-    ''' Global) or the date (when Dynamic) was never trained, or no input weights match.
+    ''' RunNetwork returns 0, in four cases: that side has no certainty table, the symbol (unless
+    ''' Global) or the date (when Dynamic) was never trained, no input weights match, or reading
+    ''' them fails.
     ''' </summary>
     Public Function LoadNetwork(ByVal bLong As Boolean, _
                                 ByVal sUniqueID As String, _
@@ -486,8 +487,8 @@ Public Class CNeuralNetwork
             ' Date to dEndDate exactly.
             dStartDate = #1/1/1970#
             dEndDate = dDate
-            ' Errors inside this block are swallowed. The arrays keep whatever was read so far,
-            ' and the method still closes the connection and returns True.
+            ' An error inside this block clears the partly read weights, and the method closes the
+            ' connection and returns False.
             Try
                 sTable = sUniqueID & CType(IIf(bLong, LONG_INPUTLAYER_TABLE, SHORT_INPUTLAYER_TABLE), String)
                 sSql = "SELECT * FROM [" & sTable & "]"
@@ -537,6 +538,8 @@ Public Class CNeuralNetwork
                     sSql = sSql & " ORDER BY ID ASC"
                     Layer2DataTable = oConn.GetDataTable(sSql, sTable)
                     If Layer2DataTable Is Nothing Then
+                        oConn.Close()
+                        oConn.Dispose()
                         Return False
                     End If
 
@@ -558,6 +561,8 @@ Public Class CNeuralNetwork
                 sSql = sSql & " ORDER BY ID ASC"
                 Layer1DataTable = oConn.GetDataTable(sSql, sTable)
                 If Layer1DataTable Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
                     Return False
                 End If
 
@@ -575,6 +580,8 @@ Public Class CNeuralNetwork
                 sSql = sSql & " ORDER BY ID ASC"
                 Layer1DataTable = oConn.GetDataTable(sSql, sTable)
                 If Layer1DataTable Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
                     Return False
                 End If
 
@@ -598,6 +605,8 @@ Public Class CNeuralNetwork
                 mnLastEpoch = -1
                 Layer1DataTable = oConn.GetDataTable(sSql, sTable)
                 If Layer1DataTable Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
                     Return False
                 End If
                 If Layer1DataTable.Rows.Count > 0 Then
@@ -616,12 +625,14 @@ Public Class CNeuralNetwork
                 Layer1DataTable.Dispose()
                 Layer1DataTable = Nothing
             Catch
+                ResetNetwork()
+                bCreateNetwork = True
             End Try
 
             oConn.Close()
             oConn.Dispose()
 
-            Return True
+            Return Not bCreateNetwork
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFuncName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFuncName, False)
         End Try
@@ -1525,7 +1536,11 @@ Public Class CNeuralNetwork
         If mbDynamic Then sSql = sSql & CType(IIf(mbGlobal, " ORDER BY ", ", "), String) & "Date ASC"
         If mbCluster Then sSql = sSql & CType(IIf(mbGlobal And Not mbDynamic, " ORDER BY ", ", "), String) & "Individual ASC"
         dtDataTable = oConn.GetDataTable(sSql, sTable)
-        If dtDataTable Is Nothing Then Exit Sub
+        If dtDataTable Is Nothing Then
+            oConn.Close()
+            oConn.Dispose()
+            Exit Sub
+        End If
 
         For i = 0 To dtDataTable.Rows.Count - 1
             Select Case nNetworkType
@@ -1601,14 +1616,12 @@ Public Class CNeuralNetwork
                 If nLongIterations > 1 Then
                     ReDim afCertaintyLong(nLongIterations)
                     GetInfo(sPath, sUniqueID, True, sSymbol, dDate, nIndividual, afCertaintyLong)
-                    ReDim Preserve afCertaintyLong(nLongIterations - 1)
                 End If
 
                 nShortIterations = GetNoOfIterations(sPath, sUniqueID, False, sSymbol, dDate, nIndividual)
                 If nShortIterations > 1 Then
                     ReDim afCertaintyShort(nShortIterations)
                     GetInfo(sPath, sUniqueID, False, sSymbol, dDate, nIndividual, afCertaintyShort)
-                    ReDim Preserve afCertaintyShort(nShortIterations - 1)
                 End If
             Else
                 nLongIterations = 0
@@ -1663,7 +1676,11 @@ Public Class CNeuralNetwork
                 sSql = sSql & AddWhereStatement(sSymbol, dtStartDate, dDate, nIndividual, False)
                 sSql = sSql & " ORDER BY Epoch ASC"
                 dtTable = oConn.GetDataTable(sSql, sTable)
-                If dtTable Is Nothing Then Return 0
+                If dtTable Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
+                    Return 0
+                End If
                 For i = 0 To dtTable.Rows.Count - 1
                     nCount = CInt(dtTable.Rows(i).Item("Epoch"))
                 Next
@@ -1722,7 +1739,11 @@ Public Class CNeuralNetwork
             sSql = sSql & AddWhereStatement(sSymbol, dtStartDate, dDate, nIndividual, False)
             sSql = sSql & " ORDER BY Epoch ASC"
             dtTable = oConn.GetDataTable(sSql, sTable)
-            If dtTable Is Nothing Then Exit Sub
+            If dtTable Is Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+                Exit Sub
+            End If
             For i = 0 To dtTable.Rows.Count - 1
                 afCertainty(i + 1) = CSng(dtTable.Rows(i).Item("Certainty"))
             Next
@@ -1914,6 +1935,7 @@ Public Class CNeuralNetwork
                     goProcess.DoEvents(True)
                 Next
             Finally
+                goProcess.PauseQueue(False)
             End Try
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFuncName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFuncName, False)
@@ -2160,6 +2182,8 @@ Public Class CNeuralNetwork
                     Next
 
                     For j = 0 To mnNumHiddenNeurons - 1
+                        ' Each sample's first-layer delta is summed afresh from zero.
+                        afDeltaIH(j) = 0
                         For k = 0 To mnNumHiddenNeuronsTwo - 1
                             Select Case Me.mnTransferFunction
                                 Case enuTransferFunction.enuHyperbolicTangent

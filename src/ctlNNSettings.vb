@@ -23,7 +23,7 @@ Public Class ctlNNSettings
     Dim mbResearch As Boolean
     ''' <summary>
     ''' While False, DirtyEvent and lstShowSettings_SelectedIndexChanged do not write control values
-    ''' back to the networks. ValidateNNSettings also clears this flag when validation fails.
+    ''' back to the networks.
     ''' </summary>
     Dim mbInitialized As Boolean
     ''' <summary>
@@ -528,8 +528,7 @@ Public Class ctlNNSettings
                 If bThrowWarnings Then MsgBox(TL("The '" & "Percent Samples Within Rescaling Range" & "' value needs to be a positive numeric value between 0 and 49!"), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
             End If
-            ' Validates the per-side fields of the shown side, and on failure clears
-            ' mbInitialized.
+            ' Validates the per-side fields of the shown side.
             If Not ValidateNNSettings(bThrowWarnings) Then Exit Function
 
             ' Zero iterations is accepted.
@@ -545,31 +544,27 @@ Public Class ctlNNSettings
     End Function
 
     ''' <summary>
-    ''' Checks only the per-side fields. Any failure sets mbInitialized to False, which stops
-    ''' write-back from DirtyEvent and from switching sides until Initialize runs again.
+    ''' Checks only the per-side fields. A failure stops only the write-back at hand, so edits are
+    ''' saved again once the fields are valid.
     ''' </summary>
     Private Function ValidateNNSettings(ByVal bThrowWarnings As Boolean) As Boolean
         If Not IsNumeric(txtMaxSamples.Text) OrElse CInt(txtMaxSamples.Text) < 1 Then
             If bThrowWarnings Then MsgBox(TL("The '" & "Max Samples" & "' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-            mbInitialized = False
             Exit Function
         End If
         ' The neuron and learning-rate checks apply only when the network has at least one input.
         If CInt(txtInputs.Text) > 0 Then
             If Not IsNumeric(txtHiddenNeurons.Text) OrElse CInt(txtHiddenNeurons.Text) < 1 Then
                 If bThrowWarnings Then MsgBox(TL("The '" & "Hidden Neurons" & "' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
             If Not IsNumeric(txtHiddenNeuronsEL.Text) OrElse CInt(txtHiddenNeuronsEL.Text) < 0 Then
                 If bThrowWarnings Then MsgBox(TL("The '" & "Extra Layer Hidden Neurons" & "' value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
             If mbResearch Then
                 If Not IsNumeric(txtLearningRate.Text) OrElse CSng(txtLearningRate.Text) < 0 Then
                     If bThrowWarnings Then MsgBox(TL("The '" & "Learning Rate" & "' value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                    mbInitialized = False
                     Exit Function
                 End If
             End If
@@ -700,7 +695,7 @@ Public Class ctlNNSettings
         Dim sProcessName As String = String.Empty
         Try
             txtBarsPriorTo.Enabled = optCustomDate.Checked
-            txtLastDate.Enabled = optCustomDate.Checked And Not mdelAddParam Is Nothing
+            txtLastDate.Enabled = optCustomDate.Checked And mdelAddParam Is Nothing
 
             'Set the dirty flag
             mbDirty = True
@@ -890,7 +885,7 @@ Public Class ctlNNSettings
             If mdelAddParam Is Nothing Then Exit Sub
             Dim saTemp(2) As String
             saTemp(2) = "Dynamic Step"
-            mdelAddParam(saTemp, enuFieldType.enuDouble, False, 0, 4, 1)
+            mdelAddParam(saTemp, enuFieldType.enuDouble, False, 0, 5, 1)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
         End Try

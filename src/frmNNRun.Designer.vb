@@ -9,7 +9,7 @@ Partial Class frmNNRun
         End If
         MyBase.Dispose(disposing)
 
-        sbMainStatus.Dispose()
+        If disposing Then sbMainStatus.Dispose()
     End Sub
 
     Private components As System.ComponentModel.IContainer

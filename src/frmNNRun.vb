@@ -71,7 +71,7 @@ Public Class frmNNRun
         Try
             Dim sMessage As String
             sMessage = "The training process is not over.  Do you want to stop and save the current network?"
-            If MsgBox(TL(sMessage), MsgBoxStyle.OKCancel Or MsgBoxStyle.Critical Or _
+            If MsgBox(TL(sMessage), MsgBoxStyle.OKCancel Or _
                 MsgBoxStyle.Question, TL("Stop Training")) = MsgBoxResult.Ok Then
 
                 sbMainStatus.Panels(0).Text = TL("Wait please...")
@@ -140,6 +140,8 @@ Public Class frmNNRun
                     ' the static for the rest of the run. Example: 10:15:30.500 to 10:16:00.000
                     ' gives 0 + 1 - 30/60 - 500/60000 = 0.4917.
                     nAverageTime = ((DateTime.Now.Hour - nHourStart) * 60) + (DateTime.Now.Minute - nMinuteStart) + ((DateTime.Now.Second - nSecondStart) / 60) + ((DateTime.Now.Millisecond - nMSStart) / (60 * 1000))
+                    ' Past midnight the hours run from 0 again, so a day is added back.
+                    If nAverageTime < 0 Then nAverageTime = nAverageTime + 24 * 60
                 End If
 
                 ' Plotting starts at epoch 2. The short plot draws the long curve up to its last

@@ -30,16 +30,21 @@ Public Class JobTests
 
         Find(Of CheckBox)(oPanel, "chkAutomatic").Checked = False
         Find(Of TextBox)(oPanel, "txtHiddenNeurons").Text = "7"
+        Find(Of TextBox)(oPanel, "txtMaxSamples").Text = ""
+        Find(Of TextBox)(oPanel, "txtMaxSamples").Text = "600"
         Find(Of ComboBox)(oPanel, "lstShowSettings").SelectedIndex = 1
         Find(Of TextBox)(oPanel, "txtMaxSamples").Text = "900"
         Find(Of TextBox)(oPanel, "txtIterations").Text = "123"
         Find(Of RadioButton)(oPanel, "optCluster").Checked = True
+        Find(Of RadioButton)(oPanel, "optCustomDate").Checked = True
+        Assert.True(Find(Of TextBox)(oPanel, "txtLastDate").Enabled)
         Assert.True(oPanel.ValidateInput(False))
         oPanel.GetValues(oLongNN, oShortNN, bShowLong)
         oPanel.FindForm().Close()
 
         Assert.False(bShowLong)
         Assert.Equal(7S, oLongNN.HiddenNeurons)
+        Assert.Equal(600, oLongNN.MaxSamples)
         Assert.False(oLongNN.Automatic)
         Assert.Equal(900, oShortNN.MaxSamples)
         Assert.Equal(3S, oShortNN.HiddenNeurons)
@@ -171,6 +176,8 @@ Public Class JobTests
         oScorer.CalculatePlotOutput(True, 3, {1S, 0S, 2S, 1S}, New Single(1) {}, afData, New Single(0, 1) {}, afLong, afShort)
         Assert.Equal({afExpected(0), 0, 0, afExpected(1)}, afLong)
         Assert.Equal({9.0F, 9, 9, 9}, afShort)
+        oScorer.Inputs = 1
+        Assert.False(oScorer.LoadNetwork(True, ID, "AAA", Today, 0))
     End Sub
 
     <Fact>
@@ -179,7 +186,7 @@ Public Class JobTests
         Dim oNN As CNeuralNetwork = NewNetwork(sPath)
         Dim afData(,) As Single = Nothing
         Dim afExpected() As Single = Nothing
-        For Each sSymbol As String In {"AAA", "BBB"}
+        For Each sSymbol As String In {"AAA", "B'B"}
             afData = Train(oNN, If(sSymbol = "AAA", 0, 3))
             afExpected = Outputs(oNN, afData)
             oNN.SaveNetwork(False, ID, sSymbol, Today, 0)
@@ -190,7 +197,7 @@ Public Class JobTests
         Assert.True(oNN.LoadDataTables(oConn, False, ID, dtWih, dtWhh, dtWho, dtGrid))
         oConn.Close()
         Dim oScorer As CNeuralNetwork = NewNetwork(sPath)
-        Assert.True(oScorer.LoadNetwork(dtWih, dtWhh, dtWho, dtGrid, "BBB", Today, 0))
+        Assert.True(oScorer.LoadNetwork(dtWih, dtWhh, dtWho, dtGrid, "B'B", Today, 0))
         Assert.Equal(afExpected, Outputs(oScorer, afData))
         Assert.False(oScorer.LoadNetwork(dtWih, dtWhh, dtWho, dtGrid, "CCC", Today, 0))
     End Sub
@@ -221,8 +228,8 @@ Public Class JobTests
         Dim afStoredLong(nEpochs) As Single, afStoredShort(nEpochs) As Single
         oNN.GetInfo(sPath, ID, True, "BBB", Today, 0, afStoredLong)
         oNN.GetInfo(sPath, ID, False, "BBB", Today, 0, afStoredShort)
-        Assert.Equal(afStoredLong.Take(nEpochs), afLong)
-        Assert.Equal(afStoredShort.Take(nEpochs), afShort)
+        Assert.Equal(afStoredLong, afLong)
+        Assert.Equal(afStoredShort, afShort)
         Assert.NotEqual(0, afShort(1))
     End Sub
 

@@ -63,6 +63,12 @@ Public Class RuleTests
         oScorer.ResetNetwork()
         Assert.True(oScorer.LoadNetwork(dtWih, dtWhh, dtWho, dtGrid, "AAA", Today, 0))
         Assert.Equal(afExpected, Outputs(oScorer, afData))
+
+        ' A batch of one sample twice moves the weights as that sample alone does.
+        oScorer.LearningRate = oNN.LearningRate
+        oNN.BatchTrain(New Single(,) {{afData(0, 0), afData(0, 1)}}, {0.5})
+        oScorer.BatchTrain(New Single(,) {{afData(0, 0), afData(0, 1)}, {afData(0, 0), afData(0, 1)}}, {0.5, 0.5})
+        Assert.Equal(Outputs(oNN, afData), Outputs(oScorer, afData))
     End Sub
 
     <Fact>
@@ -212,6 +218,7 @@ Public Class RuleTests
         Assert.True(oNN.PerformBatchTrain(afData, afTarget, afCertainty, nLastEpoch, True))
         Assert.Equal(1, nLastEpoch)
         Assert.True(oNN.PerformOnlineTrain(afData, afTarget))
+        Assert.False(CBool(GetType(OTBase2009.CProcess).GetField("mbPaused", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(OTBase2009.goProcess)))
     End Sub
 
     <Fact>
