@@ -26,7 +26,7 @@ Public Class CNeuralNetwork
     ''' <summary>
     ''' Raised once per epoch with the epoch number and the whole certainty array, indexed by epoch.
     ''' </summary>
-    Public Event BTRun(ByVal lCurrentRecord As Integer, ByVal afCertainty() As Single)
+    Public Event BTRun(ByVal nEpoch As Integer, ByVal afCertainty() As Single)
 
     ''' <summary>
     ''' Every table name is this suffix appended to the network's unique ID. The certainty (info)

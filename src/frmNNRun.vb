@@ -88,15 +88,15 @@ Public Class frmNNRun
 
     End Sub
 
-    Private Sub moNeuralNet_OTRun(ByVal nOTIteration As Integer) Handles moNeuralNet.OTRun
+    Private Sub moNeuralNet_OTRun(ByVal nSample As Integer) Handles moNeuralNet.OTRun
         Dim sError As String = String.Empty
 
         Try
             If sbMainStatus.FindForm Is Nothing = False Then
-                ' nOTIteration is zero-based, so it is shown plus one against the sample count of
+                ' nSample is zero-based, so it is shown plus one against the sample count of
                 ' the current side.
                 sbMainStatus.Panels(0).Text = TL("Initializing Network for " & _
-                    IIf(mbLong = True, "Longs", "Shorts") & " - Sample: " & nOTIteration + 1 & " of " & _
+                    IIf(mbLong = True, "Longs", "Shorts") & " - Sample: " & nSample + 1 & " of " & _
                     IIf(mbLong = True, mnNumLongs, mnNumShorts))
 
                 sbMainStatus.Panels(1).Text = TL("")
@@ -109,7 +109,7 @@ Public Class frmNNRun
 
     End Sub
 
-    Private Sub moNeuralNet_BTRun(ByVal lCurrentRecord As Integer, ByVal afCertainty() As Single) Handles moNeuralNet.BTRun
+    Private Sub moNeuralNet_BTRun(ByVal nEpoch As Integer, ByVal afCertainty() As Single) Handles moNeuralNet.BTRun
         Dim nMinutesRemaining As Integer
         Dim sError As String = String.Empty
 
@@ -119,40 +119,40 @@ Public Class frmNNRun
         Static nMinuteStart As Integer
         Static nSecondStart As Integer
         Static nMSStart As Integer
-        Static nAverageTime As Single
+        Static fEpochMinutes As Single
 
         Try
             ' Status text is skipped once the status bar is no longer on a form. Run and
             ' cmdOk_Click dispose it.
             If sbMainStatus.FindForm Is Nothing = False Then
                 sbMainStatus.Panels(0).Text = TL("Training Network for " & _
-                    IIf(mbLong = True, "Longs", "Shorts") & " - Epoch: " & lCurrentRecord & ". Certainty: " & IIf(afCertainty(lCurrentRecord) > 0, afCertainty(lCurrentRecord), 0) & " %.")
+                    IIf(mbLong = True, "Longs", "Shorts") & " - Epoch: " & nEpoch & ". Certainty: " & IIf(afCertainty(nEpoch) > 0, afCertainty(nEpoch), 0) & " %.")
 
-                If lCurrentRecord = 1 Then
+                If nEpoch = 1 Then
                     nHourStart = DateTime.Now.Hour
                     nMinuteStart = DateTime.Now.Minute
                     nSecondStart = DateTime.Now.Second
                     nMSStart = DateTime.Now.Millisecond
                 End If
 
-                If lCurrentRecord = 2 Then
+                If nEpoch = 2 Then
                     ' Time for one epoch in minutes, measured from epoch 1 to epoch 2 and kept in
                     ' the static for the rest of the run. Example: 10:15:30.500 to 10:16:00.000
                     ' gives 0 + 1 - 30/60 - 500/60000 = 0.4917.
-                    nAverageTime = ((DateTime.Now.Hour - nHourStart) * 60) + (DateTime.Now.Minute - nMinuteStart) + ((DateTime.Now.Second - nSecondStart) / 60) + ((DateTime.Now.Millisecond - nMSStart) / (60 * 1000))
+                    fEpochMinutes = ((DateTime.Now.Hour - nHourStart) * 60) + (DateTime.Now.Minute - nMinuteStart) + ((DateTime.Now.Second - nSecondStart) / 60) + ((DateTime.Now.Millisecond - nMSStart) / (60 * 1000))
                     ' Past midnight the hours run from 0 again, so a day is added back.
-                    If nAverageTime < 0 Then nAverageTime = nAverageTime + 24 * 60
+                    If fEpochMinutes < 0 Then fEpochMinutes = fEpochMinutes + 24 * 60
                 End If
 
                 ' Plotting starts at epoch 2. The short plot draws the long curve up to its last
                 ' epoch (mnLastIter) next to the short curve so far.
-                If lCurrentRecord > 1 Then
+                If nEpoch > 1 Then
 
                     If mbLong = True Then
-                        Call ctlFitnessCurve1.Initialize(TL("Certainty"), "", TL("Epochs"), 99, lCurrentRecord, Nothing, Nothing, mafCertaintyLong, 0, Nothing, Nothing, False)
+                        Call ctlFitnessCurve1.Initialize(TL("Certainty"), "", TL("Epochs"), 99, nEpoch, Nothing, Nothing, mafCertaintyLong, 0, Nothing, Nothing, False)
                     Else
                         'For Short Run, we want to see the Long training run
-                        Call ctlFitnessCurve1.Initialize(TL("Certainty"), "", TL("Epochs"), 99, mnLastIter, Nothing, Nothing, mafCertaintyLong, lCurrentRecord, Nothing, mafCertaintyShort, False)
+                        Call ctlFitnessCurve1.Initialize(TL("Certainty"), "", TL("Epochs"), 99, mnLastIter, Nothing, Nothing, mafCertaintyLong, nEpoch, Nothing, mafCertaintyShort, False)
                     End If
 
                     ctlFitnessCurve1.Refresh()
@@ -160,7 +160,7 @@ Public Class frmNNRun
                     ' Remaining epochs times the per-epoch time, rounded into an Integer. Example:
                     ' 100 epochs, at epoch 50 with 0.4917 gives 50 * 0.4917 = 24.6, shown as 25
                     ' minutes.
-                    nMinutesRemaining = (moNeuralNet.Epochs - lCurrentRecord) * nAverageTime
+                    nMinutesRemaining = (moNeuralNet.Epochs - nEpoch) * fEpochMinutes
 
                     sbMainStatus.Panels(1).Text = TL(nMinutesRemaining & " minute" & IIf(nMinutesRemaining <> 1, "s", "") & " remaining.")
                 End If
@@ -212,10 +212,10 @@ Public Class frmNNRun
                    ByVal anShortInputTypes() As Integer, _
                    ByVal bCheckConvergence As Boolean)
 
-        Dim afLongDataSet(,) As Single
-        Dim afLongTarget() As Single
-        Dim afShortDataSet(,) As Single
-        Dim afShortTarget() As Single
+        Dim afSampledDataSet(,) As Single
+        Dim afSampledTarget() As Single
+        Dim afScaledDataSet(,) As Single
+        Dim afScaledTarget() As Single
 
         Dim sError As String = String.Empty
 
@@ -234,7 +234,7 @@ Public Class frmNNRun
             Dim nNumClusterNN As Integer = 1
 
             tLastDataCollectionDate = Today
-            tFirstDataCollectionDate = CDate(#1/1/1970#)
+            tFirstDataCollectionDate = #1/1/1970#
 
             ' The process queue stays paused for the whole training run. The Finally below resumes
             ' it even if training throws.
@@ -311,18 +311,18 @@ Public Class frmNNRun
                                             moNeuralNet.Longs = moNeuralNet.GetDataSet(sUniqueID, moNeuralNet.Inputs, afRawInputsData, afRawOutputs, True, sSymbol, tFirstDataCollectionDate, tLastDataCollectionDate) - 1
 
                                             sbMainStatus.Panels(0).Text = TL("Resizing Data Set for Long Network.")
-                                            ' ResizeDataSet writes into the afLong* buffers, and
-                                            ' RescaleDataSet reads those and writes the afShort*
+                                            ' ResizeDataSet samples into the afSampled* buffers,
+                                            ' and RescaleDataSet rescales those into the afScaled*
                                             ' buffers that are trained. The short path below
                                             ' reuses the same buffers in the same way.
-                                            mnNumLongs = moNeuralNet.ResizeDataSet(moNeuralNet.Inputs, afRawInputsData, afRawOutputs, afLongDataSet, afLongTarget, nLongDataSetSize, moNeuralNet.MaxSamples)
+                                            mnNumLongs = moNeuralNet.ResizeDataSet(moNeuralNet.Inputs, afRawInputsData, afRawOutputs, afSampledDataSet, afSampledTarget, nLongDataSetSize, moNeuralNet.MaxSamples)
 
                                             moNeuralNet.Longs = mnNumLongs
                                             sbMainStatus.Panels(0).Text = TL("Rescaling Data Samples for Long Network.")
-                                            moNeuralNet.RescaleDataSet(moNeuralNet.Inputs, afLongDataSet, afLongTarget, afShortDataSet, afShortTarget, mnNumLongs, anLongInputTypes, False)
+                                            moNeuralNet.RescaleDataSet(moNeuralNet.Inputs, afSampledDataSet, afSampledTarget, afScaledDataSet, afScaledTarget, mnNumLongs, anLongInputTypes, False)
 
                                             sbMainStatus.Panels(0).Text = TL("Training Neural Network for Longs.")
-                                            RunNetwork(sUniqueID, afShortDataSet, afShortTarget, mafCertaintyLong, True, sSymbol, tLastDataCollectionDate, nCluster, bCheckConvergence)
+                                            RunNetwork(sUniqueID, afScaledDataSet, afScaledTarget, mafCertaintyLong, True, sSymbol, tLastDataCollectionDate, nCluster, bCheckConvergence)
                                         End If
 
                                         ctlNNSettings1.Terminate()
@@ -376,16 +376,14 @@ Public Class frmNNRun
                                             moNeuralNet.Shorts = moNeuralNet.GetDataSet(sUniqueID, moNeuralNet.Inputs, afRawInputsData, afRawOutputs, False, sSymbol, tFirstDataCollectionDate, tLastDataCollectionDate) - 1
 
                                             sbMainStatus.Panels(0).Text = TL("Resizing Data Set for Short Network.")
-                                            ' afLongDataSet and afLongTarget are scratch buffers
-                                            ' here, not long data.
-                                            mnNumShorts = moNeuralNet.ResizeDataSet(moNeuralNet.Inputs, afRawInputsData, afRawOutputs, afLongDataSet, afLongTarget, nShortDataSetSize, moNeuralNet.MaxSamples)
+                                            mnNumShorts = moNeuralNet.ResizeDataSet(moNeuralNet.Inputs, afRawInputsData, afRawOutputs, afSampledDataSet, afSampledTarget, nShortDataSetSize, moNeuralNet.MaxSamples)
 
                                             moNeuralNet.Shorts = mnNumShorts
                                             sbMainStatus.Panels(0).Text = TL("Rescaling Data Samples for Short Network.")
-                                            moNeuralNet.RescaleDataSet(moNeuralNet.Inputs, afLongDataSet, afLongTarget, afShortDataSet, afShortTarget, mnNumShorts, anShortInputTypes, False)
+                                            moNeuralNet.RescaleDataSet(moNeuralNet.Inputs, afSampledDataSet, afSampledTarget, afScaledDataSet, afScaledTarget, mnNumShorts, anShortInputTypes, False)
 
                                             sbMainStatus.Panels(0).Text = TL("Training Neural Network for Shorts.")
-                                            RunNetwork(sUniqueID, afShortDataSet, afShortTarget, mafCertaintyShort, False, sSymbol, tLastDataCollectionDate, nCluster, bCheckConvergence)
+                                            RunNetwork(sUniqueID, afScaledDataSet, afScaledTarget, mafCertaintyShort, False, sSymbol, tLastDataCollectionDate, nCluster, bCheckConvergence)
                                         End If
 
                                         ctlNNSettings1.Terminate()
@@ -467,7 +465,7 @@ Public Class frmNNRun
         Me.Text = TL("Train NN" & sTitle)
     End Sub
 
-    Private Sub RunNetwork(ByVal sFileName As String, _
+    Private Sub RunNetwork(ByVal sUniqueID As String, _
                            ByVal afDataSet(,) As Single, _
                            ByVal afTarget() As Single, _
                            ByRef afCertainty() As Single, _
@@ -477,14 +475,14 @@ Public Class frmNNRun
                            ByVal nIndividual As Integer, _
                            ByVal bCheckConvergence As Boolean)
 
-        Dim sngFromProgram As Single
+        Dim fLearningRate As Single
         Dim nLastIter As Integer
 
         moNeuralNet.InitializeNetwork()
 
         ' Keep the network's own learning rate for the batch phase, or 0.05 if it is zero, before
         ' the warm-up pass below overwrites it.
-        sngFromProgram = IIf(moNeuralNet.LearningRate <> 0, moNeuralNet.LearningRate, 0.05)
+        fLearningRate = IIf(moNeuralNet.LearningRate <> 0, moNeuralNet.LearningRate, 0.05)
 
         mbQuit = False
         ' The online pass always runs at a fixed 0.01. The batch pass then restores the saved
@@ -493,7 +491,7 @@ Public Class frmNNRun
 
         mbQuit = moNeuralNet.PerformOnlineTrain(afDataSet, afTarget)
         If mbQuit = False Then
-            moNeuralNet.LearningRate = sngFromProgram
+            moNeuralNet.LearningRate = fLearningRate
 
             mbQuit = moNeuralNet.PerformBatchTrain(afDataSet, afTarget, afCertainty, nLastIter, bCheckConvergence)
             mnLastIter = nLastIter
@@ -504,7 +502,7 @@ Public Class frmNNRun
         ' for the next network.
         If mbQuit = False Or cmdStopNN.Enabled = False Then
             moNeuralNet.SetCertainty(nLastIter, afCertainty)
-            moNeuralNet.SaveNetwork(bLong, sFileName, sSymbol, dEndDate, nIndividual)
+            moNeuralNet.SaveNetwork(bLong, sUniqueID, sSymbol, dEndDate, nIndividual)
             cmdStopNN.Enabled = True
         End If
 
