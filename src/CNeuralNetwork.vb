@@ -437,8 +437,8 @@ Public Class CNeuralNetwork
                                 ) _
                                         As Boolean
         Dim sFuncName As String = ""
-        Dim Layer1DataTable As DataTable
-        Dim Layer2DataTable As DataTable
+        Dim dtTable As DataTable
+        Dim dtHiddenTable As DataTable
 
         Dim sSql As String
         Dim sTable As String
@@ -494,12 +494,12 @@ Public Class CNeuralNetwork
                 sSql = "SELECT * FROM [" & sTable & "]"
                 sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dEndDate, nIndividual, False)
                 sSql = sSql & " ORDER BY ID ASC"
-                Layer1DataTable = oConn.GetDataTable(sSql, sTable)
-                If Layer1DataTable Is Nothing OrElse _
-                   (Layer1DataTable.Rows.Count = 0) Then
+                dtTable = oConn.GetDataTable(sSql, sTable)
+                If dtTable Is Nothing OrElse _
+                   (dtTable.Rows.Count = 0) Then
                     ResetNetwork()
-                    If Layer1DataTable IsNot Nothing Then Layer1DataTable.Dispose()
-                    Layer1DataTable = Nothing
+                    If dtTable IsNot Nothing Then dtTable.Dispose()
+                    dtTable = Nothing
                     oConn.Close()
                     oConn.Dispose()
                     Return False
@@ -521,14 +521,14 @@ Public Class CNeuralNetwork
                 'weights between input and hidden layer
                 'the network solution has enough data so far
                 'data for current bar must be loaded
-                For N = 0 To Layer1DataTable.Rows.Count - 1
+                For N = 0 To dtTable.Rows.Count - 1
                     For nNeuronCounter = 1 To mnNumHiddenNeurons
                         mafWih(N, nNeuronCounter - 1) = _
-                            CSng(Layer1DataTable.Rows(N).Item("H" & nNeuronCounter))
+                            CSng(dtTable.Rows(N).Item("H" & nNeuronCounter))
                     Next
                 Next N
-                Layer1DataTable.Dispose()
-                Layer1DataTable = Nothing
+                dtTable.Dispose()
+                dtTable = Nothing
 
                 'weights between hidden layer 1 and hidden layer 2
                 If mbExtraLayer Then
@@ -536,21 +536,21 @@ Public Class CNeuralNetwork
                     sSql = "SELECT * FROM [" & sTable & "]"
                     sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dEndDate, nIndividual, False)
                     sSql = sSql & " ORDER BY ID ASC"
-                    Layer2DataTable = oConn.GetDataTable(sSql, sTable)
-                    If Layer2DataTable Is Nothing Then
+                    dtHiddenTable = oConn.GetDataTable(sSql, sTable)
+                    If dtHiddenTable Is Nothing Then
                         oConn.Close()
                         oConn.Dispose()
                         Return False
                     End If
 
-                    For N = 0 To Layer2DataTable.Rows.Count - 1
+                    For N = 0 To dtHiddenTable.Rows.Count - 1
                         For nNeuronCounter = 1 To mnNumHiddenNeuronsTwo
                             mafWhh(N, nNeuronCounter - 1) = _
-                                CSng(Layer2DataTable.Rows(N).Item("H" & nNeuronCounter))
+                                CSng(dtHiddenTable.Rows(N).Item("H" & nNeuronCounter))
                         Next
                     Next N
-                    Layer2DataTable.Dispose()
-                    Layer2DataTable = Nothing
+                    dtHiddenTable.Dispose()
+                    dtHiddenTable = Nothing
                 End If
 
                 'load data from hidden layer 2 to output
@@ -559,41 +559,41 @@ Public Class CNeuralNetwork
                 sSql = "SELECT * FROM [" & sTable & "]"
                 sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dEndDate, nIndividual, False)
                 sSql = sSql & " ORDER BY ID ASC"
-                Layer1DataTable = oConn.GetDataTable(sSql, sTable)
-                If Layer1DataTable Is Nothing Then
+                dtTable = oConn.GetDataTable(sSql, sTable)
+                If dtTable Is Nothing Then
                     oConn.Close()
                     oConn.Dispose()
                     Return False
                 End If
 
-                For N = 0 To Layer1DataTable.Rows.Count - 1
+                For N = 0 To dtTable.Rows.Count - 1
                     mafWho(N) = _
-                        CSng(Layer1DataTable.Rows(N).Item("OUT"))
+                        CSng(dtTable.Rows(N).Item("OUT"))
                 Next N
-                Layer1DataTable.Dispose()
-                Layer1DataTable = Nothing
+                dtTable.Dispose()
+                dtTable = Nothing
 
                 'load grid for linear rescaling
                 sTable = sUniqueID & CType(IIf(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE), String)
                 sSql = "SELECT * FROM [" & sTable & "]"
                 sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dEndDate, nIndividual, False)
                 sSql = sSql & " ORDER BY ID ASC"
-                Layer1DataTable = oConn.GetDataTable(sSql, sTable)
-                If Layer1DataTable Is Nothing Then
+                dtTable = oConn.GetDataTable(sSql, sTable)
+                If dtTable Is Nothing Then
                     oConn.Close()
                     oConn.Dispose()
                     Return False
                 End If
 
-                For N = 0 To Layer1DataTable.Rows.Count - 1
-                    mabPerf(N) = (CInt(Layer1DataTable.Rows(N).Item("Perf")) <> 0)
+                For N = 0 To dtTable.Rows.Count - 1
+                    mabPerf(N) = (CInt(dtTable.Rows(N).Item("Perf")) <> 0)
                     For i = 0 To GRID_POINTS
                         mafGrid(N, i) = _
-                            CSng(Layer1DataTable.Rows(N).Item("Bound" & i))
+                            CSng(dtTable.Rows(N).Item("Bound" & i))
                     Next
                 Next N
-                Layer1DataTable.Dispose()
-                Layer1DataTable = Nothing
+                dtTable.Dispose()
+                dtTable = Nothing
 
                 'load epochs and certainty level
                 sTable = sUniqueID & CType(IIf(bLong, LONG_INFO_TABLE, SHORT_INFO_TABLE), String)
@@ -603,27 +603,27 @@ Public Class CNeuralNetwork
                 ' mafCertainty.
                 sSql = sSql & " ORDER BY Epoch DESC"
                 mnLastEpoch = -1
-                Layer1DataTable = oConn.GetDataTable(sSql, sTable)
-                If Layer1DataTable Is Nothing Then
+                dtTable = oConn.GetDataTable(sSql, sTable)
+                If dtTable Is Nothing Then
                     oConn.Close()
                     oConn.Dispose()
                     Return False
                 End If
-                If Layer1DataTable.Rows.Count > 0 Then
-                    mnLastEpoch = CInt(Layer1DataTable.Rows(0).Item("Epoch"))
+                If dtTable.Rows.Count > 0 Then
+                    mnLastEpoch = CInt(dtTable.Rows(0).Item("Epoch"))
                 End If
 
                 ' With no rows the epoch stays −1, which gives an empty array. Index 0 is never
                 ' written by SaveNetworkData and stays 0.
                 ReDim mafCertainty(mnLastEpoch)
-                For N = 0 To Layer1DataTable.Rows.Count - 1
+                For N = 0 To dtTable.Rows.Count - 1
                     ' Each certainty is stored at its own epoch number, so any gaps in the epochs
                     ' stay 0.
-                    mafCertainty(CInt(Layer1DataTable.Rows(N).Item("Epoch"))) = _
-                        CSng(Layer1DataTable.Rows(N).Item("Certainty"))
+                    mafCertainty(CInt(dtTable.Rows(N).Item("Epoch"))) = _
+                        CSng(dtTable.Rows(N).Item("Certainty"))
                 Next N
-                Layer1DataTable.Dispose()
-                Layer1DataTable = Nothing
+                dtTable.Dispose()
+                dtTable = Nothing
             Catch
                 ResetNetwork()
                 bCreateNetwork = True
