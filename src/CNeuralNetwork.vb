@@ -1163,9 +1163,8 @@ Public Class CNeuralNetwork
         Dim fLongCertainty, fShortCertainty As Single
         Dim nLongIterations, nShortIterations As Integer
         Dim nLongScore, nShortScore As Integer
-        Dim oDB As Database, voCIni As OTUtility2009.CIni
+        Dim oDB As Database, oIni As OTUtility2009.CIni
         Dim nSamplesLong, nSamplesShort As Integer
-        Dim oNN As CNeuralNetwork
 
         Try
             oConn = New OTUtility2009.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -1197,7 +1196,7 @@ Public Class CNeuralNetwork
 
             If bLong Then GetFinalCertainty(sPath, sUniqueID, True, sSymbol, dDate, nIndividual, nLongIterations, fLongCertainty)
             If bShort Then GetFinalCertainty(sPath, sUniqueID, False, sSymbol, dDate, nIndividual, nShortIterations, fShortCertainty)
-            voCIni = New OTUtility2009.CIni(sPath, sUniqueID)
+            oIni = New OTUtility2009.CIni(sPath, sUniqueID)
             oDB = goDBEngine.OpenDatabase(sPath, False, True)
             If bLong Then
                 ' The training time shown is the last update time of that side's input layer
@@ -1220,19 +1219,17 @@ Public Class CNeuralNetwork
                                   TL("Final certainty: ") & fLongCertainty & " %. " & vbCrLf
 
                     If mbGlobal Then
-                        nSamplesLong = voCIni.LoadData("Samples", "NumLong", 0)
+                        nSamplesLong = oIni.LoadData("Samples", "NumLong", 0)
                         If nSamplesLong > 0 Then sResultLong = sResultLong & _
                             TL("Number of collected samples: ") & nSamplesLong & ". " & vbCrLf
                     End If
                     If Not (oLongNN Is Nothing) Then
-                        oNN = oLongNN
-                        oNN.Path = sPath
-                        oNN.LoadNetwork(True, sUniqueID, sSymbol, dDate, nIndividual)
+                        oLongNN.Path = sPath
+                        oLongNN.LoadNetwork(True, sUniqueID, sSymbol, dDate, nIndividual)
                         ' The breakeven score is where a raw target of 0 falls on the rescaled
                         ' target axis, times 100. Example: target bounds −2 and 2 give (0 + 2) / 4
                         ' = 0.5, which is a score of 50.
-                        nLongScore = CInt(oNN.Rescale(0, oNN.Inputs) * 100)
-                        oNN = Nothing
+                        nLongScore = CInt(oLongNN.Rescale(0, oLongNN.Inputs) * 100)
                         sResultLong = sResultLong & "Breakeven Score: " & nLongScore & ". " & vbCrLf
                     End If
                 End If
@@ -1252,16 +1249,14 @@ Public Class CNeuralNetwork
                                    TL("Final certainty: ") & fShortCertainty & " %. " & vbCrLf
 
                     If mbGlobal Then
-                        nSamplesShort = voCIni.LoadData("Samples", "NumShort", 0)
+                        nSamplesShort = oIni.LoadData("Samples", "NumShort", 0)
                         If nSamplesShort > 0 Then sResultShort = sResultShort & _
                             TL("Number of collected samples: ") & nSamplesShort & ". " & vbCrLf
                     End If
                     If Not (oShortNN Is Nothing) Then
-                        oNN = oShortNN
-                        oNN.Path = sPath
-                        oNN.LoadNetwork(False, sUniqueID, sSymbol, dDate, nIndividual)
-                        nShortScore = CInt(oNN.Rescale(0, oNN.Inputs) * 100)
-                        oNN = Nothing
+                        oShortNN.Path = sPath
+                        oShortNN.LoadNetwork(False, sUniqueID, sSymbol, dDate, nIndividual)
+                        nShortScore = CInt(oShortNN.Rescale(0, oShortNN.Inputs) * 100)
                         sResultShort = sResultShort & "Breakeven Score: " & nShortScore & ". " & vbCrLf
                     End If
                 End If
@@ -1272,8 +1267,8 @@ Public Class CNeuralNetwork
             If Not bLong And Not bShort Then
                 sResultLong = TL("No networks for this NN Score block were trained yet.")
             Else
-                dtStartDate = voCIni.LoadData("Samples", "StartDate", Today)
-                dtEndDate = voCIni.LoadData("Samples", "EndDate", #1/1/1970#)
+                dtStartDate = oIni.LoadData("Samples", "StartDate", Today)
+                dtEndDate = oIni.LoadData("Samples", "EndDate", #1/1/1970#)
 
                 ' The range is shown only when not Dynamic and when both dates differ from their
                 ' defaults (today and 1970), which means both were stored.
@@ -1284,7 +1279,7 @@ Public Class CNeuralNetwork
                     If Not bLong Then sResultLong = vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf & sResultLong
                 End If
             End If
-            voCIni.Dispose()
+            oIni.Dispose()
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFuncName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFuncName, False)
         End Try
@@ -1416,7 +1411,6 @@ Public Class CNeuralNetwork
 
         Dim bUseNetLong As Boolean, bUseNetShort As Boolean
         Dim bUseDataLong As Boolean, bUseDataShort As Boolean
-        Dim asSymbols2() As String, adDates2() As Date, anIndividuals2() As Integer
 
         Dim dDate As Date
         Dim sSymbol As String
@@ -1442,8 +1436,7 @@ Public Class CNeuralNetwork
                     If adDatesLong Is Nothing Then adDates = adDatesShort : Exit Select
 
                     adDates = adDatesLong
-                    adDates2 = adDatesShort
-                    For Each dDate In adDates2
+                    For Each dDate In adDatesShort
                         ' The upper bound is read for each item because the array grows as new
                         ' entries are appended.
                         i = UBound(adDates)
@@ -1459,8 +1452,7 @@ Public Class CNeuralNetwork
                     If asSymbolsLong Is Nothing Then asSymbols = asSymbolsShort : Exit Select
 
                     asSymbols = asSymbolsLong
-                    asSymbols2 = asSymbolsShort
-                    For Each sSymbol In asSymbols2
+                    For Each sSymbol In asSymbolsShort
                         i = UBound(asSymbols)
                         If Array.IndexOf(asSymbols, sSymbol) < 0 Then
                             ReDim Preserve asSymbols(i + 1)
@@ -1474,8 +1466,7 @@ Public Class CNeuralNetwork
                     If anIndividualsLong Is Nothing Then anIndividuals = anIndividualsShort : Exit Select
 
                     anIndividuals = anIndividualsLong
-                    anIndividuals2 = anIndividualsShort
-                    For Each nIndividual In anIndividuals2
+                    For Each nIndividual In anIndividualsShort
                         i = UBound(anIndividuals)
                         If Array.IndexOf(anIndividuals, nIndividual) < 0 Then
                             ReDim Preserve anIndividuals(i + 1)
