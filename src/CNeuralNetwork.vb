@@ -50,8 +50,8 @@ Public Class CNeuralNetwork
     Public Const ONLINE_TRAINING_ITERS As Integer = 10
     ''' <summary>
     ''' Grid bounds run from 0 to GRID_POINTS, which gives 101 values per row stored as
-    ''' Bound0..Bound100. RescaleDataSet divides by a literal 100, so changing this constant alone
-    ''' changes what each point means.
+    ''' Bound0..Bound100. Point i lies i / GRID_POINTS of the way through the sorted values, so with
+    ''' 100 points SamplesOutOfRange counts percent.
     ''' </summary>
     Public Const GRID_POINTS As Integer = 100
 
@@ -2076,7 +2076,7 @@ Public Class CNeuralNetwork
                     Next j
                     fTarget = afTarget(i)
                     fOutput = Me.RunNetwork(afInput)
-                    fOverallError += CSng(fTarget - fOutput) ^ 2
+                    fOverallError += (fTarget - fOutput) ^ 2
                     fSquareOfTotals += fTarget ^ 2
                 Next i
 
@@ -2110,7 +2110,7 @@ Public Class CNeuralNetwork
 
                 goProcess.DoEvents(True)
             Loop While bTrainAgain
-            nLastEpoch = CShort(nEpochCount)
+            nLastEpoch = nEpochCount
 
             'did the network collapse (nans present in weights)
             If (mbQuit Or Not Me.CheckConvergence()) Then Return True
@@ -2140,7 +2140,7 @@ Public Class CNeuralNetwork
             ReDim afTempInputs(mnNumInputs - 1)
             ReDim afDeltaIH(mnNumHiddenNeurons - 1)
             ReDim afDeltaWih(mnNumInputs, mnNumHiddenNeurons - 1)
-            ' This could also be est as UBound(afDataSet, 1) + 1
+            ' The sample count below could also be set as UBound(afData, 1) + 1.
             ReDim afDeltaHO(mnNumHiddenNeurons)
             ' With an empty target array the loops add nothing, and the final division is 0/0 in
             ' Single arithmetic. That sets every weight to NaN, and CheckConvergence then reports
@@ -2545,7 +2545,7 @@ Public Class CNeuralNetwork
                         ' column, clamped to the last row. Example with 200 rows: point 50 takes
                         ' row 100, and point 100 would be row 200 so it takes row 199. CInt rounds
                         ' halves to even.
-                        mafGrid(j, i) = af(CInt(Math.Min(i / 100 * lSize, CDbl(lSize - 1))), j)
+                        mafGrid(j, i) = af(CInt(Math.Min(i / GRID_POINTS * lSize, CDbl(lSize - 1))), j)
                     Next
                     ' Inputs of type 1 or 2 get no rescaling; every other type is rescaled.
                     mabPerf(j) = (anInputTypes(j) <> 1) And (anInputTypes(j) <> 2)
@@ -2563,7 +2563,7 @@ Public Class CNeuralNetwork
                     Next
                 Next
                 For i = 0 To GRID_POINTS
-                    mafGrid(nNumInputs, i) = afTgt(CInt(Math.Min(i / 100 * lSize, CDbl(lSize - 1))))
+                    mafGrid(nNumInputs, i) = afTgt(CInt(Math.Min(i / GRID_POINTS * lSize, CDbl(lSize - 1))))
                 Next
                 ' The target row is always rescaled.
                 mabPerf(nNumInputs) = True
