@@ -976,9 +976,8 @@ Public Class ctlNNSettings
             If mdelAddParam Is Nothing Then Exit Sub
             ' Per-side parameters take the side shown in lstShowSettings as a name prefix, giving
             ' for example "Long Transfer Function".
-            Dim sText As String = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Transfer Function"
             Dim saTemp(2) As String
-            saTemp(2) = sText
+            saTemp(2) = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Transfer Function"
             mdelAddParam(saTemp, enuFieldType.enuBoolean, True, -1, 0, 1)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
@@ -990,9 +989,8 @@ Public Class ctlNNSettings
         Dim sProcessName As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            Dim sText As String = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Hidden Neurons"
             Dim saTemp(2) As String
-            saTemp(2) = sText
+            saTemp(2) = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Hidden Neurons"
             mdelAddParam(saTemp, enuFieldType.enuDouble, False, 0, 0, 0)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
@@ -1004,9 +1002,8 @@ Public Class ctlNNSettings
         Dim sProcessName As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            Dim sText As String = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Max Samples"
             Dim saTemp(2) As String
-            saTemp(2) = sText
+            saTemp(2) = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Max Samples"
             mdelAddParam(saTemp, enuFieldType.enuDouble, False, 0, 0, 0)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
@@ -1018,9 +1015,8 @@ Public Class ctlNNSettings
         Dim sProcessName As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            Dim sText As String = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Hidden Neurons EL"
             Dim saTemp(2) As String
-            saTemp(2) = sText
+            saTemp(2) = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Hidden Neurons EL"
             mdelAddParam(saTemp, enuFieldType.enuDouble, False, 0, 0, 0)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
@@ -1032,9 +1028,8 @@ Public Class ctlNNSettings
         Dim sProcessName As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            Dim sText As String = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Extra Layer"
             Dim saTemp(2) As String
-            saTemp(2) = sText
+            saTemp(2) = IIf(lstShowSettings.SelectedIndex = 0, "Long", "Short") & " Extra Layer"
             mdelAddParam(saTemp, enuFieldType.enuBoolean, True, -1, 0, 1)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcessName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sProcessName, True)
