@@ -1159,7 +1159,7 @@ Public Class CNeuralNetwork
                            )
         Dim sFuncName As String = ""
         Dim oConn As OTUtility2009.CADOConnection
-        Dim dtStartDate, dtEndDate As Date
+        Dim dStartDate, dEndDate As Date
         Dim fLongCertainty, fShortCertainty As Single
         Dim nLongIterations, nShortIterations As Integer
         Dim nLongScore, nShortScore As Integer
@@ -1267,15 +1267,15 @@ Public Class CNeuralNetwork
             If Not bLong And Not bShort Then
                 sResultLong = TL("No networks for this NN Score block were trained yet.")
             Else
-                dtStartDate = oIni.LoadData("Samples", "StartDate", Today)
-                dtEndDate = oIni.LoadData("Samples", "EndDate", #1/1/1970#)
+                dStartDate = oIni.LoadData("Samples", "StartDate", Today)
+                dEndDate = oIni.LoadData("Samples", "EndDate", #1/1/1970#)
 
                 ' The range is shown only when not Dynamic and when both dates differ from their
                 ' defaults (today and 1970), which means both were stored.
-                If Not mbDynamic AndAlso dtStartDate < Today AndAlso _
-                   dtEndDate > #1/1/1970# Then
+                If Not mbDynamic AndAlso dStartDate < Today AndAlso _
+                   dEndDate > #1/1/1970# Then
                     sResultLong = sResultLong & vbCrLf & _
-                                  "Data Collection Date Range: " & dtStartDate & " to " & dtEndDate & "." & vbCrLf & vbCrLf
+                                  "Data Collection Date Range: " & dStartDate & " to " & dEndDate & "." & vbCrLf & vbCrLf
                     If Not bLong Then sResultLong = vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf & sResultLong
                 End If
             End If
@@ -1297,14 +1297,14 @@ Public Class CNeuralNetwork
                                   ByVal nIndividual As Integer, _
                                   ByRef nCount As Integer, _
                                   ByRef fCertainty As Single)
-        Dim dtStartDate As Date
+        Dim dStartDate As Date
         Dim dtTable As DataTable
         Dim sTable As String
         Dim i As Integer
         Dim sSql As String
         Dim oConn As OTUtility2009.CADOConnection
 
-        dtStartDate = #1/1/1970#
+        dStartDate = #1/1/1970#
 
         oConn = New OTUtility2009.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
                                "Jet OLEDB:Engine Type=5;" & _
@@ -1331,7 +1331,7 @@ Public Class CNeuralNetwork
         End If
 
         sSql = "SELECT * FROM [" & sTable & "]"
-        sSql = sSql & AddWhereStatement(sSymbol, dtStartDate, dDate, nIndividual, False)
+        sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dDate, nIndividual, False)
         sSql = sSql & " ORDER BY Epoch ASC"
         dtTable = oConn.GetDataTable(sSql, sTable)
         If Not dtTable Is Nothing Then
@@ -1638,7 +1638,7 @@ Public Class CNeuralNetwork
         Dim sTable, sSql As String
         Dim oConn As OTUtility2009.CADOConnection
         Dim i As Integer, nCount As Integer
-        Dim dtStartDate As Date
+        Dim dStartDate As Date
 
         Try
             oConn = New OTUtility2009.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -1661,10 +1661,10 @@ Public Class CNeuralNetwork
 
             sTable = sUniqueID & CType(IIf(bLong, LONG_INFO_TABLE, SHORT_INFO_TABLE), String)
             bExists = oConn.TableExists(sTable)
-            dtStartDate = #1/1/1970#
+            dStartDate = #1/1/1970#
             If bExists Then
                 sSql = "SELECT * FROM [" & sTable & "]"
-                sSql = sSql & AddWhereStatement(sSymbol, dtStartDate, dDate, nIndividual, False)
+                sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dDate, nIndividual, False)
                 sSql = sSql & " ORDER BY Epoch ASC"
                 dtTable = oConn.GetDataTable(sSql, sTable)
                 If dtTable Is Nothing Then
@@ -1701,7 +1701,7 @@ Public Class CNeuralNetwork
         Dim dtTable As DataTable
         Dim sTable, sSql As String
         Dim oConn As OTUtility2009.CADOConnection
-        Dim dtStartDate As Date
+        Dim dStartDate As Date
 
         Try
             oConn = New OTUtility2009.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -1721,13 +1721,13 @@ Public Class CNeuralNetwork
                                    "Persist Security Info=False" & _
                                    ";Data Source=" & sPath)
 
-            dtStartDate = #1/1/1970#
+            dStartDate = #1/1/1970#
 
             oConn.Open()
 
             sTable = sUniqueID & CType(IIf(bLong, LONG_INFO_TABLE, SHORT_INFO_TABLE), String)
             sSql = "SELECT * FROM [" & sTable & "]"
-            sSql = sSql & AddWhereStatement(sSymbol, dtStartDate, dDate, nIndividual, False)
+            sSql = sSql & AddWhereStatement(sSymbol, dStartDate, dDate, nIndividual, False)
             sSql = sSql & " ORDER BY Epoch ASC"
             dtTable = oConn.GetDataTable(sSql, sTable)
             If dtTable Is Nothing Then
